@@ -79,7 +79,7 @@ Public Class ContactComboBox
         Me._FullProtect = FullProtect
     End Sub
 
-    Public Sub New(ByVal FieldName As String, ByVal FullProtect As Boolean)
+    Public Sub New(ByVal FieldName As String, Optional ByVal FullProtect As Boolean = True)
         If ACTAPP.CurrentViewName <> "Act.UI.IContactDetailView" Then
             Throw New clsLayoutControlsException("Current View is incompatible.") : End If
 

@@ -125,7 +125,7 @@ Public Class LayoutTabPage
         Return oResult
     End Function
 
-    Public Shared Function GetTabPages(ByVal ViewType As RecordType) As ArrayList
+    Public Shared Function GetTabPages(ByVal ViewType As Act.Framework.RecordType) As ArrayList
         ' Populate a list of all the Tab Control's Tab Pages
         Dim arReturn As New ArrayList()
         Dim arExclude As New ArrayList()
