@@ -13,7 +13,7 @@ Public Module Host
     End Sub
 
     ''' <summary>Creates each class of the Plugins folder's DLLs that implements IPlugin, calls
-    ''' OnLoad, then logs on (AfterLogon, then the contact detail view shown).</summary>
+    ''' OnLoad, then logs on (AfterLogon, then the contact detail view shown) and shows the window.</summary>
     Public Function Start(ByVal DatabaseFile As String, ByVal UserLogOn As String) As ActApplication
         Dim App As New ActApplication(DatabaseFile)
         For Each sFile As String In Directory.GetFiles(Path.Combine(Application.StartupPath, "Plugins"))
@@ -25,6 +25,7 @@ Public Module Host
             Next
         Next
         App.Logon(UserLogOn)
+        App.Explorer.Show()
         Return App
     End Function
 

@@ -29,9 +29,10 @@ Public Module Run
             Dim Start As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" ""{2}""", Path.Combine(Bin, "Security.Tests.exe"), Body.Method.DeclaringType.AssemblyQualifiedName, Body.Method.Name)) With {.UseShellExecute = False, .RedirectStandardError = True}
             Start.EnvironmentVariables("HOME") = Home
             Using p As Process = Process.Start(Start)
-                Dim Errors As String = p.StandardError.ReadToEnd
-                Assert.True(p.WaitForExit(120000), "The run did not end.")
-                Assert.True(p.ExitCode = 0, Errors)
+                Dim Errors As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync
+                If Not p.WaitForExit(60000) Then p.Kill()
+                p.WaitForExit()
+                Assert.True(p.ExitCode = 0, Errors.Result)
             End Using
         Finally
             Directory.Delete(Home, True)
@@ -75,10 +76,12 @@ Public Class Dialogs
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                                    If f.Modal AndAlso f.Visible AndAlso Not Seen.Contains(f) Then
                                        Seen.Add(f)
+                                       Console.Error.WriteLine("Dialog: " & f.GetType.Name & " " & f.Text)
                                        Dim Text As FieldInfo = f.GetType.GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                                        If Text IsNot Nothing Then Messages.Add(CStr(Text.GetValue(f)))
                                        If Queue.Count = 0 Then Throw New InvalidOperationException("Unexpected dialog " & f.Text)
-                                       Queue.Dequeue().Invoke(f)
+                                       ' Posted, so that a dialog the answer opens is seen by the next tick.
+                                       f.BeginInvoke(Queue.Dequeue(), f)
                                    End If
                                Next
                            End Sub
@@ -97,7 +100,63 @@ Public Class Dialogs
         b.PerformClick()
     End Sub
 
+    ''' <summary>Clicks a message box, then answers the dialog of type T that it stood over.</summary>
+    Public Shared Function AfterMessage(Of T As Form)(ByVal Answer As Action(Of Form)) As Action(Of Form)
+        Return Sub(f)
+                   Click(f)
+                   Dim d As Form = Application.OpenForms.OfType(Of T).Single
+                   d.BeginInvoke(Answer, d)
+               End Sub
+    End Function
+
     Public Shared Function Find(Of T As Control)(ByVal f As Control, ByVal Name As String) As T
         Return CType(f.Controls.Find(Name, True)(0), T)
     End Function
 End Class
+
+''' <summary>Writes settings through the administrator plug-in's own data classes, as its
+''' settings window does, for the database Test.pad.</summary>
+Public Module Settings
+    Public Function List(ByVal ParamArray Items() As String) As ArrayList
+        Return New ArrayList(Items)
+    End Function
+
+    ''' <summary>The password in the registry and both files; Users is pairs of user and scheme.</summary>
+    Public Sub Write(ByVal Password As String, ByVal Scheme As String, ByVal Full As ArrayList, ByVal Init As ArrayList, ByVal Tabs As ArrayList, ByVal ExpoFull As ArrayList, ByVal ExpoHide As ArrayList, ByVal MenuHide As Boolean, ByVal ParamArray Users() As String)
+        Dim d As New Fenmelix.AdvFieldProtection.clsDataFileData(Path.Combine(Run.DataFolder, "Data.dat"), "Test")
+        d.AddScheme(Scheme, Full, Init, Tabs, ExpoFull, ExpoHide, MenuHide)
+        d.Password = Password
+        d.Save()
+        Dim u As New Fenmelix.AdvFieldProtection.clsUserFileData(Path.Combine(Run.DataFolder, "Users.dat"), "Test")
+        For i As Integer = 0 To Users.Length - 1 Step 2
+            u.UsersData(Users(i)) = Users(i + 1)
+        Next
+        u.Password = Password
+        u.Save()
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ACT").SetValue("Insfp", Fenmelix.AdvFieldProtection.Crypto.EncryptString(Password))
+    End Sub
+End Module
+
+''' <summary>Reads the example host's current view as a person sees it.</summary>
+Public Module View
+    Public Function All(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(x) New Control() {x}.Concat(All(x)))
+    End Function
+
+    ''' <summary>The control of the current view bound to the field "TABLE.COLUMN".</summary>
+    Public Function Field(ByVal App As ActApplication, ByVal Name As String) As Control
+        Return All(App.CurrentView).Single(Function(c) c.GetType.GetProperties.Any(Function(p) p.Name.EndsWith("FieldDescriptor") AndAlso p.GetValue(c, Nothing) IsNot Nothing AndAlso p.GetValue(c, Nothing).Name = Name))
+    End Function
+
+    Public Function Named(ByVal App As ActApplication, ByVal Name As String) As Control
+        Return All(App.CurrentView).Single(Function(c) c.Name = Name)
+    End Function
+
+    Public Function PickLists(ByVal App As ActApplication) As IEnumerable(Of Control)
+        Return All(App.CurrentView).Where(Function(c) c.GetType.Name.EndsWith("PickListControl", StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Public Function EditItemsEnabled(ByVal App As ActApplication) As Boolean()
+        Return App.MenuToolbarManager.Items.Select(Function(i) i.Enabled).ToArray
+    End Function
+End Module
