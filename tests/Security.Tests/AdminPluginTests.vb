@@ -7,17 +7,17 @@ Imports Fenmelix.AdvFieldProtection
 Public Class AdminPluginTests
     Private Const cToolsUrn As String = "act-ui://com.act/application/menu/tools/Advanced Field Protection"
 
-    Private Shared Function ToolsEntry(ByVal App As ActApplication) As CommandBarControl
+    Friend Shared Function ToolsEntry(ByVal App As ActApplication) As CommandBarControl
         Return App.Explorer.CommandBarCollection("Connected Menus").ControlCollection(cToolsUrn)
     End Function
 
-    Private Shared Sub Continue_Trial(ByVal f As Form)
+    Friend Shared Sub Continue_Trial(ByVal f As Form)
         Assert.IsType(Of FormTrial)(f)
         Assert.Contains("Days left: 21", Dialogs.Find(Of Label)(f, "lblTrial").Text)
         Dialogs.Click(f, "btnContinue")
     End Sub
 
-    Private Shared Sub Login(ByVal f As Form, ByVal Password As String)
+    Friend Shared Sub Login(ByVal f As Form, ByVal Password As String)
         Assert.IsType(Of frmLogin)(f)
         Dialogs.Find(Of TextBox)(f, "txtPassword").Text = Password
         Dialogs.Click(f, "btnOK")

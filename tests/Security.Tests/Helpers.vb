@@ -100,6 +100,11 @@ Public Class Dialogs
         b.PerformClick()
     End Sub
 
+    ''' <summary>Answers Yes in a message box.</summary>
+    Public Shared Sub Yes(ByVal f As Form)
+        f.Controls.OfType(Of Button).Single(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick()
+    End Sub
+
     ''' <summary>Clicks a message box, then answers the dialog of type T that it stood over.</summary>
     Public Shared Function AfterMessage(Of T As Form)(ByVal Answer As Action(Of Form)) As Action(Of Form)
         Return Sub(f)
