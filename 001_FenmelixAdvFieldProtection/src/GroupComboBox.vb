@@ -83,13 +83,13 @@ Public Class GroupComboBox
         Return t
     End Function
     ''' <summary>
-    ''' Reads the value through the field descriptor for ApplicationState.CurrentContact. The setter
+    ''' Reads the value through the field descriptor for ApplicationState.CurrentGroup. The setter
     ''' only changes the control's text, not the record.
     ''' </summary>
     Public Property Value() As Object
         Get
             If Not _Field Is Nothing Then
-                Return _Field.GetValue(ACTAPP.ApplicationState.CurrentContact)
+                Return _Field.GetValue(ACTAPP.ApplicationState.CurrentGroup)
             Else
                 Return Nothing
             End If

@@ -68,7 +68,7 @@ Public Class EnforcerTests
     <Fact>
     Public Sub ProtectIfNotBlankLocksAFieldOnceItHoldsAValue()
         Run.Fresh(Sub()
-                      Settings.Write("pw", "Init", List(), List("TBL_CONTACT.REFERREDBY", "TBL_CONTACT.VIP"), List(), List(), List(), False, "Ann Lee", "Init")
+                      Settings.Write("pw", "Init", List(), List("TBL_CONTACT.REFERREDBY", "TBL_CONTACT.VIP", "TBL_GROUP.DESCRIPTION"), List(), List(), List(), False, "Ann Lee", "Init")
                       Dim App As ActApplication = ActHost.Host.Start(Run.Database, "ann")
                       Dim Referred As Control = View.Field(App, "TBL_CONTACT.REFERREDBY")
                       Dim Vip As Control = View.Field(App, "TBL_CONTACT.VIP")
@@ -83,6 +83,11 @@ Public Class EnforcerTests
                       App.MoveRecord(-1)
                       Assert.Equal("Dana Fox", Referred.Text)
                       Assert.False(Referred.Enabled)
+                      App.UIGroupManager.ShowDetailView()
+                      Dim Description As Control = View.Field(App, "TBL_GROUP.DESCRIPTION")
+                      Assert.True(Description.Enabled)
+                      App.MoveRecord(1)
+                      Assert.False(Description.Enabled)
                   End Sub)
     End Sub
 
