@@ -77,6 +77,9 @@ Namespace Act.UI
             Dim PanelDetail As New Panel With {.Name = "PanelDetail", .Dock = DockStyle.Top, .TabIndex = 0}
             Dim PanelTabs As New Panel With {.Name = "PanelTabs", .Dock = DockStyle.Fill, .TabIndex = 1}
             Dim Tabs As New TabControl With {.Name = "Tabs", .Dock = DockStyle.Fill}
+            ' Every view has the host's own tabs, which the plug-ins pass over by name.
+            Tabs.TabPages.Add(New TabPage("Notes") With {.Name = "notesTab"})
+            Tabs.TabPages.Add(New TabPage("History") With {.Name = "historyTab"})
             PanelTabs.Controls.Add(Tabs)
             Controls.Add(PanelTabs)
             Controls.Add(PanelDetail)

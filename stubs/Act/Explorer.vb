@@ -77,7 +77,7 @@ Namespace Act.UI
 
         Friend Sub New(ByVal App As ActApplication)
             Me.App = App
-            Size = New Size(640, 520)
+            Size = New Size(640, 680)
             Dim fileMenu As New ToolStripMenuItem("&File")
             Dim logonMenu As New ToolStripMenuItem("Log on as")
             For Each u As User In App.ActFramework.Users

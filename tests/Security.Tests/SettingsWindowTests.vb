@@ -73,12 +73,14 @@ Public Class SettingsWindowTests
                                        Dialogs.Click(f, "btnOK")
                                    End Sub,
                                    Sub(f)
-                                       ' A new scheme: one contact field fully protected, one tab hidden.
+                                       ' A new scheme: a contact and a company field fully protected, one tab hidden.
                                        Dim cbo As ComboBox = Dialogs.Find(Of ComboBox)(f, "cboSchemes")
                                        cbo.SelectedIndex = cbo.Items.Count - 1
                                        Dialogs.Find(Of TextBox)(f, "txtName").Text = "Sales"
                                        Check(Dialogs.Find(Of CheckedListBox)(f, "lstFullProtect"), "Phone")
                                        Check(Dialogs.Find(Of CheckedListBox)(f, "lstTabs"), "Salary")
+                                       Dialogs.Find(Of ListBox)(f, "lstCategories").SelectedIndex = 1
+                                       Check(Dialogs.Find(Of CheckedListBox)(f, "lstFullProtect"), "Revenue")
                                        Dialogs.Click(f, "btnOK")
                                    End Sub,
                                    AddressOf Dialogs.Yes,
@@ -95,7 +97,7 @@ Public Class SettingsWindowTests
                                        Dialogs.Click(f, "btnDelete")
                                    End Sub,
                                    Dialogs.AfterMessage(Of frmSchemes)(Sub(f) Dialogs.Click(f, "btnOK")))
-                      Assert.Equal({"TBL_CONTACT.PHONE"}, Renamed.ToArray)
+                      Assert.Equal({"TBL_CONTACT.PHONE", "TBL_COMPANY.REVENUE"}, Renamed.ToArray)
                       Assert.Empty(New clsDataFileData(DataFile, "Test").SchemesData)
                       Assert.Equal("_None", New clsUserFileData(UsersFile, "Test").UsersData("Ann Lee"))
                   End Sub)
