@@ -131,6 +131,13 @@ Public Class Plugin
 
     End Sub
     Private Sub ClearAllFakeControls()
+        ' The covers leave the view with their entries, or a cover from an earlier pass would stay
+        ' over a field whose value has changed since.
+        For Each Covers As ArrayList In New ArrayList() {arrContactCheckBoxes, arrContactPictureBoxes, arrCompanyCheckBoxes, arrCompanyPictureBoxes, arrGroupCheckBoxes, arrGroupPictureBoxes}
+            For Each Cover As Control In Covers
+                Cover.Dispose()
+            Next
+        Next
         arrContactCheckBoxes.Clear()
         arrContactPictureBoxes.Clear()
         arrCompanyCheckBoxes.Clear()

@@ -80,6 +80,7 @@ Public Class EnforcerTests
                       App.MoveRecord(1)
                       Assert.True(Referred.Enabled)
                       Assert.True(Vip.Visible)
+                      Assert.DoesNotContain(Vip.Parent.Controls.OfType(Of PictureBox), Function(p) p.Visible AndAlso p.Location = Vip.Location)
                       App.MoveRecord(-1)
                       Assert.Equal("Dana Fox", Referred.Text)
                       Assert.False(Referred.Enabled)
