@@ -116,7 +116,8 @@ Namespace Act.UI
         ''' reloaded, raises AfterLogon, then shows the contact view as ShowDetailView does.
         ''' </summary>
         Public Sub Logon(ByVal UserLogOn As String)
-            ActFramework.CurrentUser = ActFramework.Users.First(Function(u) u.UserLogOn = UserLogOn)
+            ActFramework.CurrentUser = ActFramework.Users.FirstOrDefault(Function(u) u.UserLogOn = UserLogOn)
+            If ActFramework.CurrentUser Is Nothing Then Throw New ArgumentException("The database has no user " & UserLogOn & ".")
             Store()
             _CurrentView = Nothing
             For Each v As DetailView In Views.Values
