@@ -68,19 +68,26 @@ Public Class EnforcerTests
     <Fact>
     Public Sub ProtectIfNotBlankLocksAFieldOnceItHoldsAValue()
         Run.Fresh(Sub()
-                      Settings.Write("pw", "Init", List(), List("TBL_CONTACT.REFERREDBY", "TBL_CONTACT.VIP", "TBL_GROUP.DESCRIPTION"), List(), List(), List(), False, "Ann Lee", "Init")
+                      Settings.Write("pw", "Init", List(), List("TBL_CONTACT.REFERREDBY", "TBL_CONTACT.VIP", "TBL_CONTACT.PHOTO", "TBL_GROUP.DESCRIPTION"), List(), List(), List(), False, "Ann Lee", "Init")
+                      Using Photo As New Drawing.Bitmap(8, 8)
+                          Photo.Save(Path.Combine(Run.Bin, "photo.png"), Drawing.Imaging.ImageFormat.Png)
+                      End Using
                       Dim App As ActApplication = ActHost.Host.Start(Run.Database, "ann")
                       Dim Referred As Control = View.Field(App, "TBL_CONTACT.REFERREDBY")
                       Dim Vip As Control = View.Field(App, "TBL_CONTACT.VIP")
+                      Dim Picture As Control = View.Field(App, "TBL_CONTACT.PHOTO")
                       Assert.True(Referred.Enabled)
-                      ' The ticked check box is covered by a picture of its state.
+                      ' The ticked check box is covered by a picture of its state, the picture by a disabled copy.
                       Assert.False(Vip.Visible)
                       Assert.Contains(Vip.Parent.Controls.OfType(Of PictureBox), Function(p) p.Visible AndAlso p.Location = Vip.Location)
+                      Assert.False(Picture.Visible)
+                      Assert.Contains(Picture.Parent.Controls.OfType(Of PictureBox), Function(p) p.Visible AndAlso Not p.Enabled AndAlso p.Image IsNot Nothing AndAlso p.Location = Picture.Location)
                       Referred.Text = "Dana Fox"
                       App.MoveRecord(1)
                       Assert.True(Referred.Enabled)
                       Assert.True(Vip.Visible)
                       Assert.DoesNotContain(Vip.Parent.Controls.OfType(Of PictureBox), Function(p) p.Visible AndAlso p.Location = Vip.Location)
+                      Assert.True(Picture.Visible)
                       App.MoveRecord(-1)
                       Assert.Equal("Dana Fox", Referred.Text)
                       Assert.False(Referred.Enabled)
