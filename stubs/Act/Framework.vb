@@ -129,7 +129,7 @@ Namespace Act.Framework.Database
             If Record IsNot Nothing Then Record.Values.TryGetValue(ColumnName.ToUpper, v)
             If Kind = "CheckBox" Then Return CStr(v = "True")
             If String.IsNullOrEmpty(v) Then Return Nothing
-            If Kind = "Picture" Then Return Image.FromFile(v)
+            If Kind = "Picture" Then Return If(IO.File.Exists(v), Image.FromFile(v), Nothing)
             Return v
         End Function
     End Class
