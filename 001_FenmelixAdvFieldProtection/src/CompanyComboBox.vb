@@ -135,6 +135,9 @@ Public Class CompanyComboBox
         Set(ByVal value As Boolean)
             ' If value is false, disable control.
             If TypeOf _cbo Is CompanyCheckBox Then
+                ' A cover left from an earlier lock goes first, so enabling shows the box and
+                ' disabling again leaves one cover.
+                RemoveCovers(arrCompanyCheckBoxes)
                 If Not value Then
                     Dim objCbox As CompanyCheckBox = CType(_cbo, CompanyCheckBox)
 
@@ -172,6 +175,7 @@ Public Class CompanyComboBox
 
                 End If
             ElseIf TypeOf _cbo Is CompanyPictureBox Then
+                RemoveCovers(arrCompanyPictureBoxes)
                 If Not value Then
                     ' Create logo picturebox
                     Dim pic5 As New PictureBox
@@ -242,6 +246,18 @@ Public Class CompanyComboBox
                 Exit For
             End If
         Next ctrl
+    End Sub
+
+    ''' <summary>
+    ''' Takes the covers of this wrapper's control off the view and out of the list.
+    ''' </summary>
+    Private Sub RemoveCovers(ByVal arr As ArrayList)
+        For i As Integer = arr.Count - 1 To 0 Step -1
+            If arr(i).Tag.LayoutControl Is _cbo Then
+                arr(i).Dispose()
+                arr.RemoveAt(i)
+            End If
+        Next
     End Sub
 
     ''' <summary>

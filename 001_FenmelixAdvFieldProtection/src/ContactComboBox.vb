@@ -144,6 +144,9 @@ Public Class ContactComboBox
             ' A checkbox is not disabled. It is hidden and covered by a 13x13 image of its
             ' state at this moment, so later value changes do not update the image.
             If TypeOf Me._cbo Is ContactCheckBox Then
+                ' A cover left from an earlier lock goes first, so unlocking shows the box and
+                ' locking again leaves one cover.
+                RemoveCovers(arrContactCheckBoxes)
                 If Not Value Then
                     Dim cContactCheckBox As ContactCheckBox = Me._cbo
                     Dim pic As New PictureBox
@@ -181,6 +184,7 @@ Public Class ContactComboBox
             ElseIf TypeOf Me._cbo Is ContactPictureBox Then
                 ' The picture is copied into a disabled PictureBox of the same size, placed
                 ' over the hidden original.
+                RemoveCovers(arrContactPictureBoxes)
                 If Not Value Then
                     Dim pic As New PictureBox
                     pic.Enabled = False
@@ -206,12 +210,12 @@ Public Class ContactComboBox
             End If
 
             ' The company and contact name fields have a companion button that must follow the
-            ' same enabled state. If no button is found, this throws.
+            ' same enabled state, where the layout has one.
             If Me._Field.Name = cCompanyFieldName _
                 OrElse Me._Field.Name = cContactFieldName Then
                 ' This local shadows the cControl field.
                 Dim cControl As Control = GetSpecialButton()
-                cControl.Enabled = Value
+                If Not cControl Is Nothing Then cControl.Enabled = Value
             End If
         End Set
     End Property
@@ -264,6 +268,18 @@ Public Class ContactComboBox
                     ctl = cControl.GetNextControl(ctl, True)
                 End While
                 Exit For
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Takes the covers of this wrapper's control off the view and out of the list.
+    ''' </summary>
+    Private Sub RemoveCovers(ByVal arr As ArrayList)
+        For i As Integer = arr.Count - 1 To 0 Step -1
+            If arr.Item(i).Tag.LayoutControl Is Me._cbo Then
+                arr.Item(i).Dispose()
+                arr.RemoveAt(i)
             End If
         Next
     End Sub

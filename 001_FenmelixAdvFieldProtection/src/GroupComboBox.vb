@@ -126,6 +126,9 @@ Public Class GroupComboBox
             ' A locked tick box is hidden and covered by a 13 by 13 picture of its current state.
             ' The picture is tagged with this wrapper and kept in arrGroupCheckBoxes.
             If TypeOf _cbo Is GroupCheckBox Then
+                ' A cover left from an earlier lock goes first, so unlocking shows the box and
+                ' locking again leaves one cover.
+                RemoveCovers(arrGroupCheckBoxes)
                 If Not Value Then
                     Dim gcb As GroupCheckBox = CType(_cbo, GroupCheckBox)
                     Dim c As New PictureBox
@@ -146,8 +149,6 @@ Public Class GroupComboBox
                     _cbo.Parent.Controls.Add(c)
                     c.BringToFront()
                 Else
-                    ' Unlocking only shows the box again; the cover picture is left in place and
-                    ' in the list.
                     _cbo.visible = True
                 End If
                 Exit Property
@@ -167,6 +168,7 @@ Public Class GroupComboBox
             ElseIf TypeOf _cbo Is GroupPictureBox Then
                 ' A locked picture is covered by a disabled copy with the same image, size and
                 ' position.
+                RemoveCovers(arrGroupPictureBoxes)
                 If Not Value Then
                     Dim p As New PictureBox
                     p.Enabled = False
@@ -181,8 +183,6 @@ Public Class GroupComboBox
                     _cbo.Parent.Controls.Add(p)
                     p.BringToFront()
                 Else
-                    ' Unlocking only shows the picture again; the cover is left in place and in
-                    ' the list.
                     _cbo.visible = True
                 End If
                 Exit Property
@@ -252,6 +252,18 @@ Public Class GroupComboBox
         Next
     End Sub
 
+
+    ''' <summary>
+    ''' Takes the covers of this wrapper's control off the view and out of the list.
+    ''' </summary>
+    Private Sub RemoveCovers(ByVal arr As ArrayList)
+        For i As Integer = arr.Count - 1 To 0 Step -1
+            If arr.Item(i).Tag.LayoutControl Is _cbo Then
+                arr.Item(i).Dispose()
+                arr.RemoveAt(i)
+            End If
+        Next
+    End Sub
 
     Private Function GetControlFromArray(ByVal arr As ArrayList, ByVal Name As String) As Object
         For i As Integer = 0 To arr.Count - 1

@@ -158,7 +158,8 @@ Public Class LayoutTabPage
                 Exit For
             End If
         Next c
-        If Not tcTabLayout.Tag Is Nothing Then
+        ' A view without tab pages has no tab control to read hidden names from.
+        If Not tcTabLayout Is Nothing AndAlso Not tcTabLayout.Tag Is Nothing Then
             Dim a() As String = tcTabLayout.Tag.ToString.Split(New [Char]() {CChar("|")})
             Dim i As Integer
             For i = 0 To a.GetUpperBound(0)

@@ -269,9 +269,8 @@ Public Class IniReader
     '=======================================================
     ' * Close()
     Public Sub Close(ByVal bSave As Boolean)
-        Update()
-        m_sIniFile = ""
         If bSave Then Update()
+        m_sIniFile = ""
     End Sub
 
     '=======================================================
@@ -318,8 +317,8 @@ Public Class IniReader
 
         For Each Node In m_xIniDoc.DocumentElement.ChildNodes
             ' avoid duplicates: for some reason XmlDocument keeps such
-            If nCheck.IndexOf(Node.Name) = -1 Then
-                nCheck = nCheck & Node.Name
+            If nCheck.IndexOf("|" & Node.Name & "|") = -1 Then
+                nCheck = nCheck & "|" & Node.Name & "|"
 
 
                 asRet(asRet.GetUpperBound(0)) = Node.Name
@@ -360,7 +359,8 @@ Public Class IniReader
         Dim Node As Xml.XmlNode
         Dim Nodes As Xml.XmlNodeList = m_xIniDoc.SelectNodes("/Settings/" & sSection)
         If Not Nodes Is Nothing Then
-            For Each Node In Nodes
+            ' The matches are read in full first, since removing a node moves the lazy list.
+            For Each Node In Nodes.Cast(Of Xml.XmlNode).ToList
                 m_xIniDoc.DocumentElement.RemoveChild(Node)
             Next
         End If

@@ -81,6 +81,9 @@ Module Module1
   ''' schemes file, role check. Any failed step exits before the settings window opens.
   ''' </summary>
   Public Sub LaunchIt(ByVal ACTAPPL As ActApplication)
+    ' Removed first, so each error is shown once however many times the entry is clicked.
+    RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf UnhandledException
+    RemoveHandler Application.ThreadException, AddressOf GlobalExceptionControl
     AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf UnhandledException
     AddHandler Application.ThreadException, AddressOf GlobalExceptionControl
 

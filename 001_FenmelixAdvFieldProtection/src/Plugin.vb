@@ -60,6 +60,9 @@ Public Class Plugin
       ' Removed at logoff, so the command and menu item are not left for the next logon, which
       ' adds them again.
       RemoveMenuItem("act-ui://com.act/application/menu/tools/" & cAppName)
+      ' The next logon adds them again; no view change re-adds the item in between.
+      RemoveHandler ACTAPP.ActFramework.Database.BeforeDatabaseLock, AddressOf ACTAPP_BeforeDatabaseLock
+      RemoveHandler ACTAPP.CurrentViewChanged, AddressOf ACTAPP_CurrentViewChanged
 
     Catch ex As Exception
       Dim f As New FormError(ex.ToString)

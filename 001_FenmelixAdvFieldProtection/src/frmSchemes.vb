@@ -30,6 +30,8 @@ Partial Public Class frmSchemes
     Public bSchemesDeleted As Boolean = False
     Public colNamesChanged As New Hashtable
     Private bFenmelix As Boolean
+    ''' <summary>Data.dat as it stood when the form opened, which Cancel puts back.</summary>
+    Private OrigDataFileData As clsDataFileData
 
     Public Sub New()
         MyBase.New()
@@ -48,6 +50,7 @@ Partial Public Class frmSchemes
         ' Only the presence of the plugin file decides whether the Advanced Layout Tools button
         ' can appear.
         bFenmelix = t.Exists
+        OrigDataFileData = New clsDataFileData(DataFileData.FileLocation, sDBName)
         Populate_lstCategories()
         Populate_cboSchemes(Nothing)
         cboSchemes.Focus()
@@ -85,9 +88,11 @@ Partial Public Class frmSchemes
             If MessageBox.Show("Do you want to cancel all changes made?", cAppName, _
                                        MessageBoxButtons.YesNo, MessageBoxIcon.Question, _
                                        MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
-                ' Replaces the in-memory data with a fresh object built from the same file
-                ' location and sDBName.
-                DataFileData = New clsDataFileData(DataFileData.FileLocation, sDBName)
+                ' Each save was written at once, so the data read when the form opened is
+                ' written back, and no rename is left for the caller to follow.
+                DataFileData = OrigDataFileData
+                DataFileData.Save()
+                colNamesChanged.Clear()
                 DialogResult = DialogResult.Cancel
             Else
                 ' Answering No keeps what was saved and returns OK.
@@ -230,6 +235,7 @@ Partial Public Class frmSchemes
                 End Try
             End While
         End If
+        lst.ResumeLayout()
 
     End Sub
 
@@ -241,6 +247,16 @@ Partial Public Class frmSchemes
             ' Ask if they want to save
             If MessageBox.Show("Do you want to save the changes you made to this scheme?", cAppName, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
                 ' Save changes made
+                If txtName.Text = "" OrElse txtName.Text = cTypeAName Then
+                    'Error. Don't allow save; the scheme being edited stays selected
+                    MessageBox.Show("Please give a name to your new scheme.", cAppName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    bSkip = True
+                    cboSchemes.Text = IIf(sCurrentScheme = "", cNewItem, sCurrentScheme)
+                    bSkip = False
+                    txtName.Text = ""
+                    txtName.Focus()
+                    Exit Sub
+                End If
                 bSkip = True
                 ' Passes the entry just picked, so the rebuilt list keeps that selection.
                 SaveChanges(cboSchemes.Text)
@@ -275,16 +291,19 @@ Partial Public Class frmSchemes
             arrFenmelixToHide.Clear()
             arrTabsToHide.Clear()
             chkMenus.Checked = True
+            Me.bMenuDisable = True
         End If
         ' bAuto makes lst_ItemCheck ignore check changes while the lists are refilled.
         Me.bAuto = True
         'Will still have to be refreshed, in case previous scheme referenced different category
-        Populate_lstFields(lstFullProtect, arrFieldsToFullyProtect, 0)
-        Populate_lstFields(lstInitProtect, arrFieldsToInitProtect, 0)
-        Populate_lstTabs(lstTabs, arrTabsToHide, 0)
+        ' The lists show the record type selected in lstCategories, mapped as its handler does.
+        Dim rType As RecordType = IIf(lstCategories.SelectedIndex < 2, lstCategories.SelectedIndex, RecordType.tbl_Group)
+        Populate_lstFields(lstFullProtect, arrFieldsToFullyProtect, rType)
+        Populate_lstFields(lstInitProtect, arrFieldsToInitProtect, rType)
+        Populate_lstTabs(lstTabs, arrTabsToHide, rType)
         'If the Advanced Layout datapak is installed, load the Controls Browser
         If Me.bFenmelix = True Then
-            arrFenmelixControls = FenmelixControl.GetControls(0)
+            arrFenmelixControls = FenmelixControl.GetControls(rType)
             ' The button shows only when the record type has controls to offer.
             btnALT.Visible = arrFenmelixControls.Count > 0
         End If
@@ -304,11 +323,11 @@ Partial Public Class frmSchemes
     Private Sub lstCategories_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstCategories.SelectedIndexChanged
         ' The lists show one record type, but the arrays hold checks for every type, keyed as
         ' TABLE.COLUMN. Pending checks must be copied into the arrays before the lists are
-        ' refilled, or they would be lost.
-        isDirty = CheckForChangesInDisplayed()
-        If isDirty Then
+        ' refilled, or they would be lost. They, and a rename, stay pending until saved.
+        If CheckForChangesInDisplayed() Then
             'Save changes temporarily
             UpdateItemsToProtect()
+            isDirty = True
         End If
         ' Indices 0 and 1 are cast straight to RecordType, so the order Contact, Company in
         ' Populate_lstCategories must match those RecordType values. Group is passed by name

@@ -150,8 +150,13 @@ Module Module1
         End If
         Dim fil As New FileInfoExt(ACTAPP.ActFramework.ActDatabase.DatabasePath)
         sDBName = fil.CoreFileName
-        swTraceFile.WriteLine("sDBName=" & sDBName)
-        swTraceFile.Flush()
+        Try   'Tracing
+            If bTracingOn Then
+                swTraceFile.WriteLine("sDBName=" & sDBName)
+                swTraceFile.Flush()
+            End If
+        Catch 'Tracing
+        End Try
         Key = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ACT")
         ' With no stored password the value defaults to "". Every protection step below is then
         ' skipped, and LaunchIt returns False.
@@ -337,8 +342,13 @@ Module Module1
                     Catch ex As Exception
                     End Try
                 Catch ex As Exception
-                    swTraceFile.WriteLine(ex.Message)
-                    swTraceFile.Flush()
+                    Try   'Tracing
+                        If bTracingOn Then
+                            swTraceFile.WriteLine(ex.Message)
+                            swTraceFile.Flush()
+                        End If
+                    Catch 'Tracing
+                    End Try
                 End Try
             Next
             If FenmelixFullyProtect.Count > 0 Then
@@ -635,7 +645,7 @@ Module Module1
                 Next
             Catch ex As Exception
             End Try
-        ElseIf Not ACTAPP.CurrentViewName.IndexOf("Group") = 0 Then
+        ElseIf sCurrentViewName.IndexOf("GroupDetail") > -1 Then
             Dim ValueCbo As Integer
             Try
                 For ValueCbo = 0 To arrGroupCheckBoxes.Count - 1
@@ -788,5 +798,10 @@ Module Module1
         Catch ex As Exception
 
         End Try
+        ' Unlocking hands the fields back to the scheme, whose protection holds on them too.
+        If Not Protect Then
+            ProtectFullFields(arrFieldsToFullyProtect, arrFenmelixToFullyProtect, arrFenmelixToHide)
+            ProtectInitFields(arrFieldsToInitProtect)
+        End If
     End Sub
 End Module

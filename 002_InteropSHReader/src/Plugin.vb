@@ -56,11 +56,15 @@ Public Class Plugin
                 ' The view-change handler is attached only when there are fields to init-protect,
                 ' but a layout load still runs the full rule pass through
                 ' ACTAPP_CurrentViewChanged.
+                ' Each is removed first, so a later logon of the run does not attach it twice.
+                RemoveHandler ACTAPP.CurrentViewChanged, AddressOf Me.ACTAPP_CurrentViewChanged
                 If arrFieldsToInitProtect.Count > 0 Then
                     AddHandler ACTAPP.CurrentViewChanged, AddressOf Me.ACTAPP_CurrentViewChanged
                 End If
 
+                RemoveHandler Me.ACTAPP.ApplicationState.LayoutLoaded, AddressOf ACTAPP_LayoutChanged
                 AddHandler Me.ACTAPP.ApplicationState.LayoutLoaded, AddressOf ACTAPP_LayoutChanged
+                RemoveHandler Me.ACTAPP.ViewLoaded, AddressOf ACTAPP_ViewLoaded
                 AddHandler Me.ACTAPP.ViewLoaded, AddressOf ACTAPP_ViewLoaded
 
             End If
@@ -124,7 +128,7 @@ Public Class Plugin
 
             If bMyRecord Then
                 ' ProtectMyRecordFields, but only when contact view shown
-                If ACTAPP.CurrentViewName.IndexOf("ContactDetail") > -1 Then ProtectMyRecordFields(CType(ACTAPP.ApplicationState.CurrentContact, Act.Framework.MutableEntities.MutableEntity).ID.ToString = cMyRecordID)
+                If ACTAPP.CurrentViewName.IndexOf("ContactDetail") > -1 AndAlso ACTAPP.ApplicationState.CurrentContact IsNot Nothing Then ProtectMyRecordFields(CType(ACTAPP.ApplicationState.CurrentContact, Act.Framework.MutableEntities.MutableEntity).ID.ToString = cMyRecordID)
             End If
 
         End If
@@ -150,7 +154,7 @@ Public Class Plugin
 
         If bMyRecord Then
             ' ProtectMyRecordFields, but only when contact view shown
-            If ACTAPP.CurrentViewName.IndexOf("ContactDetail") > -1 Then ProtectMyRecordFields(CType(ACTAPP.ApplicationState.CurrentContact, Act.Framework.MutableEntities.MutableEntity).ID.ToString = cMyRecordID)
+            If ACTAPP.CurrentViewName.IndexOf("ContactDetail") > -1 AndAlso ACTAPP.ApplicationState.CurrentContact IsNot Nothing Then ProtectMyRecordFields(CType(ACTAPP.ApplicationState.CurrentContact, Act.Framework.MutableEntities.MutableEntity).ID.ToString = cMyRecordID)
         End If
 
         ProtectInitFields(arrFieldsToInitProtect)

@@ -36,6 +36,22 @@ Public Class EnforcerTests
     End Sub
 
     <Fact>
+    Public Sub SchemeIsAppliedWhenTheTraceLogCannotBeWritten()
+        Run.Fresh(Sub()
+                      WriteSalesScheme()
+                      Dim TraceLog As String = Path.Combine(Run.DataFolder, "Trace.log")
+                      Directory.CreateDirectory(TraceLog)
+                      Try
+                          Dim App As ActApplication = ActHost.Host.Start(Run.Database, "ann")
+                          Assert.False(View.Field(App, "TBL_CONTACT.PHONE").Enabled)
+                          Assert.False(View.Named(App, "fxRating").Enabled)
+                      Finally
+                          Directory.Delete(TraceLog)
+                      End Try
+                  End Sub)
+    End Sub
+
+    <Fact>
     Public Sub UserWithoutEntryHasEveryPickListDisabled()
         Run.Fresh(Sub()
                       WriteSalesScheme()
@@ -85,12 +101,15 @@ Public Class EnforcerTests
                       Referred.Text = "Dana Fox"
                       App.MoveRecord(1)
                       Assert.True(Referred.Enabled)
+                      ' The covers leave the view once their fields open, and a field locked again has one.
                       Assert.True(Vip.Visible)
-                      Assert.DoesNotContain(Vip.Parent.Controls.OfType(Of PictureBox), Function(p) p.Visible AndAlso p.Location = Vip.Location)
+                      Assert.DoesNotContain(Vip.Parent.Controls.OfType(Of PictureBox), Function(p) p.Location = Vip.Location)
                       Assert.True(Picture.Visible)
+                      Assert.DoesNotContain(Picture.Parent.Controls.OfType(Of PictureBox), Function(p) p IsNot Picture AndAlso p.Location = Picture.Location)
                       App.MoveRecord(-1)
                       Assert.Equal("Dana Fox", Referred.Text)
                       Assert.False(Referred.Enabled)
+                      Assert.Single(Vip.Parent.Controls.OfType(Of PictureBox), Function(p) p.Location = Vip.Location)
                       App.UIGroupManager.ShowDetailView()
                       Dim Description As Control = View.Field(App, "TBL_GROUP.DESCRIPTION")
                       Assert.True(Description.Enabled)
@@ -103,17 +122,25 @@ Public Class EnforcerTests
     Public Sub MyRecordFieldsAreLockedOnTheUsersOwnRecordOnly()
         Run.Fresh(Sub()
                       File.WriteAllText(Path.Combine(Run.DataFolder, "MyRecord.txt"), "")
-                      Settings.Write("pw", "Init", List(), List("TBL_CONTACT.REFERREDBY"), List(), List(), List(), False, "Ann Lee", "Init")
+                      Settings.Write("pw", "Init", List("TBL_CONTACT.BUSINESS_STATE"), List("TBL_CONTACT.REFERREDBY"), List(), List(), List(), False, "Ann Lee", "Init")
                       Dim App As ActApplication = ActHost.Host.Start(Run.Database, "ann")
                       Dim Names As String() = {"TBL_CONTACT.FULLNAME", "TBL_CONTACT.COMPANYNAME", "TBL_CONTACT.BUSINESS_CITY"}
                       Assert.All(Names, Sub(n) Assert.True(View.Field(App, n).Enabled))
+                      ' A field the scheme protects stays so on the other records.
+                      Assert.False(View.Field(App, "TBL_CONTACT.BUSINESS_STATE").Enabled)
                       App.MoveRecord(1)
                       Assert.All(Names, Sub(n) Assert.False(View.Field(App, n).Enabled))
                       Dim Name As Control = View.Field(App, "TBL_CONTACT.FULLNAME")
-                      Assert.False(Name.Parent.Controls.OfType(Of Button).Single(Function(b) b.Left = Name.Right + 2 AndAlso b.Top = Name.Top).Enabled)
+                      Dim NameButton As Button = Name.Parent.Controls.OfType(Of Button).Single(Function(b) b.Left = Name.Right + 2 AndAlso b.Top = Name.Top)
+                      Assert.False(NameButton.Enabled)
                       Assert.True(View.Field(App, "TBL_CONTACT.PHONE").Enabled)
                       App.MoveRecord(1)
                       Assert.All(Names, Sub(n) Assert.True(View.Field(App, n).Enabled))
+                      Assert.False(View.Field(App, "TBL_CONTACT.BUSINESS_STATE").Enabled)
+                      ' A layout whose name button stands elsewhere still has the fields locked.
+                      NameButton.Left += 1
+                      App.MoveRecord(-1)
+                      Assert.All(Names, Sub(n) Assert.False(View.Field(App, n).Enabled))
                   End Sub)
     End Sub
 End Class

@@ -55,6 +55,17 @@ Public Class RuleTests
                       Ini.DeleteKey("User", "a b")
                       Assert.False(Ini.KeyExists("User", "a b"))
                       Assert.Empty(Ini.GetKeys("Scheme"))
+                      ' A section named inside an earlier one's name is listed.
+                      Ini.SetKeyValue("ExpoCtrlFull", "k", "1")
+                      Ini.SetKeyValue("Full", "k", "1")
+                      Assert.Equal({"User", "ExpoCtrlFull", "Full"}, Ini.GetSections)
+                      ' Close saves only when asked to.
+                      Ini.Close(False)
+                      Assert.Equal({"a b", "c"}, New IniReader(sFile).GetKeys("User"))
+                      Ini = New IniReader(sFile)
+                      Ini.DeleteKey("User", "a b")
+                      Ini.Close(True)
+                      Assert.Equal({"c"}, New IniReader(sFile).GetKeys("User"))
                   End Sub)
     End Sub
 

@@ -104,6 +104,49 @@ Public Class SettingsWindowTests
     End Sub
 
     <Fact>
+    Public Sub SchemesEditorAsksBeforeLosingEditsAndItsCancelPutsTheSchemesBack()
+        Run.Fresh(Sub()
+                      ' The administrator's own scheme hides every tab of the company view.
+                      Settings.Write("pw", "Sales", List("TBL_CONTACT.PHONE"), List(), List("Company.Notes", "Company.History"), List(), List(), False, "Chris Admin", "Sales")
+                      Dim App As ActApplication = ActHost.Host.Start(Run.Database, "admin")
+                      Dim Saved As clsDataFileData = Nothing
+                      OpenSettings(App, "pw",
+                                   Sub(f)
+                                       Dialogs.Click(f, "btnSchemes")
+                                       Saved = New clsDataFileData(DataFile, "Test")
+                                       Dialogs.Click(f, "btnSchemes")
+                                       Dialogs.Click(f, "btnCancel")
+                                   End Sub,
+                                   Sub(f)
+                                       Dim cbo As ComboBox = Dialogs.Find(Of ComboBox)(f, "cboSchemes")
+                                       cbo.SelectedItem = "Sales"
+                                       Check(Dialogs.Find(Of CheckedListBox)(f, "lstFullProtect"), "Referred By")
+                                       Dialogs.Find(Of ListBox)(f, "lstCategories").SelectedIndex = 1
+                                       ' A new scheme, not named: its lists keep to the company fields.
+                                       cbo.SelectedIndex = cbo.Items.Count - 1
+                                       Check(Dialogs.Find(Of CheckedListBox)(f, "lstFullProtect"), "Revenue")
+                                       cbo.SelectedItem = "Sales"
+                                       Assert.Equal("Create new scheme", cbo.Text)
+                                       Dialogs.Find(Of TextBox)(f, "txtName").Text = "Accounts"
+                                       Dialogs.Click(f, "btnOK")
+                                   End Sub,
+                                   AddressOf Dialogs.Yes, AddressOf Dialogs.Yes, AddressOf Dialogs.Click, AddressOf Dialogs.Yes,
+                                   Sub(f)
+                                       Dialogs.Find(Of ComboBox)(f, "cboSchemes").SelectedItem = "Accounts"
+                                       Check(Dialogs.Find(Of CheckedListBox)(f, "lstFullProtect"), "Phone")
+                                       Dialogs.Find(Of ComboBox)(f, "cboSchemes").SelectedItem = "Sales"
+                                       Dialogs.Click(f, "btnCancel")
+                                   End Sub,
+                                   AddressOf Dialogs.Yes, AddressOf Dialogs.Yes)
+                      Assert.Equal("Please give a name to your new scheme.", Dialogs.Messages(2))
+                      Assert.Equal({"Accounts", "Sales"}, Saved.SchemesData.Keys.Cast(Of String).OrderBy(Function(s) s).ToArray)
+                      Assert.Equal({"TBL_CONTACT.PHONE", "TBL_CONTACT.REFERREDBY"}, Saved.GetItemsToProtect("Sales", clsDataFileData.ProtectType.Full).ToArray)
+                      Assert.Equal({"TBL_COMPANY.REVENUE"}, Saved.GetItemsToProtect("Accounts", clsDataFileData.ProtectType.Full).ToArray)
+                      Assert.Equal({"TBL_COMPANY.REVENUE"}, New clsDataFileData(DataFile, "Test").GetItemsToProtect("Accounts", clsDataFileData.ProtectType.Full).ToArray)
+                  End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AdvancedLayoutToolsChooseAddInControlsToDisableAndHide()
         Run.Fresh(Sub()
                       Dim App As ActApplication = ActHost.Host.Start(Run.Database, "admin")
