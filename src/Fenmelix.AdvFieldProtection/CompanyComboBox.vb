@@ -66,12 +66,12 @@ Public Class CompanyComboBox
             Throw New clsLayoutControlsException("Current View is incompatible.")
         End If
 
-        ' The name must contain a dot, for example "Company.Hierarchy". Without one, s2(1) throws
+        ' The name must contain a dot, for example "Company.Hierarchy". Without one, astr(1) throws
         ' IndexOutOfRangeException. The part after the first dot is compared without regard to
         ' case.
-        Dim s2() As String = FieldName.Split("."c)
+        Dim astr() As String = FieldName.Split("."c)
 
-        If UCase(s2(1)) = "HIERARCHY" Then
+        If UCase(astr(1)) = "HIERARCHY" Then
             ' Hierarchy control
             _Field = Nothing
             ' The hierarchy combo box has no field descriptor, so Value returns Nothing for it.
@@ -142,22 +142,22 @@ Public Class CompanyComboBox
                     Dim objCbox As CompanyCheckBox = CType(_cbo, CompanyCheckBox)
 
                     ' Create check box image
-                    Dim pic1 As New PictureBox
+                    Dim pic As New PictureBox
                     '--- create the image for comboboxes
                     If objCbox.Checked Then
-                        pic1.image = Image.FromStream(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Fenmelix.AdvFieldProtection.checked.gif"))
+                        pic.image = Image.FromStream(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Fenmelix.AdvFieldProtection.checked.gif"))
                     Else
-                        pic1.image = Image.FromStream(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Fenmelix.AdvFieldProtection.unchecked.gif"))
+                        pic.image = Image.FromStream(System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Fenmelix.AdvFieldProtection.unchecked.gif"))
                     End If
                     ' The image is fixed at 13×13 pixels, whatever size the check box has.
-                    pic1.Size = New System.Drawing.Size(13, 13)
-                    pic1.Tag = Me
-                    pic1.visible = True
-                    pic1.Location = _cbo.location
-                    arrCompanyCheckBoxes.Add(pic1)
+                    pic.Size = New System.Drawing.Size(13, 13)
+                    pic.Tag = Me
+                    pic.visible = True
+                    pic.Location = _cbo.location
+                    arrCompanyCheckBoxes.Add(pic)
                     _cbo.visible = False
-                    _cbo.Parent.Controls.Add(pic1)
-                    pic1.BringToFront()
+                    _cbo.Parent.Controls.Add(pic)
+                    pic.BringToFront()
                 Else
                     _cbo.visible = True
                 End If
@@ -178,17 +178,17 @@ Public Class CompanyComboBox
                 RemoveCovers(arrCompanyPictureBoxes)
                 If Not value Then
                     ' Create logo picturebox
-                    Dim pic5 As New PictureBox
-                    pic5.Enabled = False
-                    pic5.Image = _cbo.image
-                    pic5.Size = _cbo.size
-                    pic5.Tag = Me
-                    pic5.Visible = True
-                    pic5.Location = _cbo.location
-                    arrCompanyPictureBoxes.Add(pic5)
+                    Dim pic As New PictureBox
+                    pic.Enabled = False
+                    pic.Image = _cbo.image
+                    pic.Size = _cbo.size
+                    pic.Tag = Me
+                    pic.Visible = True
+                    pic.Location = _cbo.location
+                    arrCompanyPictureBoxes.Add(pic)
                     _cbo.visible = False
-                    _cbo.Parent.Controls.Add(pic5)
-                    pic5.BringToFront()
+                    _cbo.Parent.Controls.Add(pic)
+                    pic.BringToFront()
                 Else
                     _cbo.visible = True
                 End If

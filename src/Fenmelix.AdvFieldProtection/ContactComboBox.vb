@@ -220,16 +220,16 @@ Public Class ContactComboBox
         End Set
     End Property
 
-    Private Sub test1(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub CheckBox_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim cCheckBox As ContactCheckBox = sender
-        RemoveHandler cCheckBox.Click, AddressOf test
-        RemoveHandler cCheckBox.Paint, AddressOf test1
-        AddHandler cCheckBox.Click, AddressOf test
-        AddHandler cCheckBox.Paint, AddressOf test1
+        RemoveHandler cCheckBox.Click, AddressOf CheckBox_Click
+        RemoveHandler cCheckBox.Paint, AddressOf CheckBox_Paint
+        AddHandler cCheckBox.Click, AddressOf CheckBox_Click
+        AddHandler cCheckBox.Paint, AddressOf CheckBox_Paint
         sender.enabled = False
     End Sub
 
-    Private Sub test(ByVal Sender As Object, ByVal e As System.EventArgs)
+    Private Sub CheckBox_Click(ByVal Sender As Object, ByVal e As System.EventArgs)
         Sender.checked = Not Sender.checked
     End Sub
 
@@ -327,8 +327,8 @@ Public Class ContactComboBox
             If TypeOf cControl Is System.Windows.Forms.Panel Then
 
                 If cControl.Name = "PanelDetail" Then
-                    Dim test As Object = ScanForControl(cControl, Field)
-                    If Not test Is Nothing Then Return test
+                    Dim found As Object = ScanForControl(cControl, Field)
+                    If Not found Is Nothing Then Return found
                 ElseIf cControl.Name = "PanelTabs" Then
                     For i2 As Integer = 0 To cControl.Controls.Count - 1
                         If cControl.Controls.Item(i2).Name = "Tabs" Then
@@ -344,8 +344,8 @@ Public Class ContactComboBox
                                     AndAlso cControl.Controls.Item(i3).Name <> "groupsTab" _
                                     AndAlso cControl.Controls.Item(i3).Name <> "secondaryTab" _
                                     AndAlso cControl.Controls.Item(i3).Name <> "libraryTab" Then
-                                    Dim test As Object = ScanForControl(cControl.Controls.Item(i3), Field)
-                                    If Not test Is Nothing Then Return test
+                                    Dim found As Object = ScanForControl(cControl.Controls.Item(i3), Field)
+                                    If Not found Is Nothing Then Return found
                                 End If
                             Next
                         End If
@@ -400,8 +400,8 @@ Public Class ContactComboBox
             Else
                 If Container.Controls(i).CompanyName = "Fenmelix.Tabs.CustomComponent" Then
                     For i2 As Integer = 0 To Container.Controls(i).Controls.Count - 1
-                        Dim test As Object = ScanForControl(Container.Controls(i).Controls(i2), Field)
-                        If Not test Is Nothing Then Return test
+                        Dim found As Object = ScanForControl(Container.Controls(i).Controls(i2), Field)
+                        If Not found Is Nothing Then Return found
                     Next
                 End If
             End If

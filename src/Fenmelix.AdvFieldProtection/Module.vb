@@ -84,45 +84,45 @@ Public Class FenmelixControl
     ''' "fenmelix", in any case, are considered. Returns Nothing when no control matches.
     ''' </summary>
     Private Function GetControl(ByVal TypeName As String, ByVal Name As String) As Object
-        Dim wkctrl, rws As Control
-        Dim row, resu, idx As Integer
+        Dim wkctrl, tabs As Control
+        Dim iPage, iChild, idx As Integer
         For Each Control As System.Windows.Forms.Control In CType(ACTAPP.CurrentView, System.Windows.Forms.ContainerControl).Controls
             If Control.Name = "PanelDetail" Then
-                For resu = 0 To Control.Controls.Count - 1
+                For iChild = 0 To Control.Controls.Count - 1
                     ' In PanelDetail only the name is compared. On tab pages the type name must
                     ' match too.
-                    If LCase(Control.Controls(resu).GetType.Module.Name).IndexOf("fenmelix") = 0 Then
-                        If Control.Controls(resu).Name = Name Then
-                            Return Control.Controls(resu)
+                    If LCase(Control.Controls(iChild).GetType.Module.Name).IndexOf("fenmelix") = 0 Then
+                        If Control.Controls(iChild).Name = Name Then
+                            Return Control.Controls(iChild)
                         End If
                     End If
                 Next
             ElseIf Control.Name = "PanelTabs" Then
-                For resu = 0 To Control.Controls.Count - 1
-                    If Control.Controls(resu).Name = "Tabs" Then
-                        rws = Control.Controls(resu)
-                        For row = 0 To rws.Controls.Count - 1
-                            If rws.Controls(row).Name = "notesTab" Then
+                For iChild = 0 To Control.Controls.Count - 1
+                    If Control.Controls(iChild).Name = "Tabs" Then
+                        tabs = Control.Controls(iChild)
+                        For iPage = 0 To tabs.Controls.Count - 1
+                            If tabs.Controls(iPage).Name = "notesTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "contactsTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "contactsTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "historyTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "historyTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "activitiesTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "activitiesTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "notesTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "notesTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "opportunityTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "opportunityTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "groupsTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "groupsTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "secondaryTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "secondaryTab" Then
                                 Continue For
-                            ElseIf rws.Controls(row).Name = "libraryTab" Then
+                            ElseIf tabs.Controls(iPage).Name = "libraryTab" Then
                                 Continue For
                             End If
 
-                            wkctrl = rws.Controls(row)
+                            wkctrl = tabs.Controls(iPage)
                             For idx = 0 To wkctrl.Controls.Count - 1
 
                                 If LCase(wkctrl.Controls(idx).GetType.Module.Name).IndexOf("fenmelix") = 0 Then
@@ -172,31 +172,31 @@ Public Class FenmelixControl
             ElseIf Control.Name = "PanelTabs" Then
                 For j = 0 To Control.Controls.Count - 1
                     If Control.Controls(j).Name = "Tabs" Then
-                        Dim rws As Control
-                        rws = Control.Controls(j)
-                        For k = 0 To rws.Controls.Count - 1
-                            If rws.Controls(k).Name = "notesTab" Then
+                        Dim tabs As Control
+                        tabs = Control.Controls(j)
+                        For k = 0 To tabs.Controls.Count - 1
+                            If tabs.Controls(k).Name = "notesTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "contactsTab" Then
+                            ElseIf tabs.Controls(k).Name = "contactsTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "historyTab" Then
+                            ElseIf tabs.Controls(k).Name = "historyTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "activitiesTab" Then
+                            ElseIf tabs.Controls(k).Name = "activitiesTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "notesTab" Then
+                            ElseIf tabs.Controls(k).Name = "notesTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "opportunityTab" Then
+                            ElseIf tabs.Controls(k).Name = "opportunityTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "groupsTab" Then
+                            ElseIf tabs.Controls(k).Name = "groupsTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "secondaryTab" Then
+                            ElseIf tabs.Controls(k).Name = "secondaryTab" Then
                                 Continue For
-                            ElseIf rws.Controls(k).Name = "libraryTab" Then
+                            ElseIf tabs.Controls(k).Name = "libraryTab" Then
                                 Continue For
                             End If
 
                             Dim wkctrl As Control
-                            wkctrl = rws.Controls(k)
+                            wkctrl = tabs.Controls(k)
                             For l = 0 To wkctrl.Controls.Count - 1
 
                                 If LCase(wkctrl.Controls(l).GetType.Module.Name).IndexOf("fenmelix") = 0 Then
