@@ -264,24 +264,19 @@ Public Class CompanyComboBox
     ''' Returns the first entry whose Tag name matches, or Nothing when there is no match.
     ''' </summary>
     Private Function GetControlFromArray(ByVal arr As ArrayList, ByVal Name As String) As Object
-        Dim r As Object
         Dim i As Integer
 
         For i = 0 To arr.Count - 1
             If arr(i).Tag.name = Name Then
-                r = arr(i)
-                Exit For
+                Return arr(i)
             End If
         Next
-        Return r
     End Function
 
     Private Function Convert(ByVal Field As Act.Framework.Database.FieldDescriptor) As Act.Framework.Companies.CompanyFieldDescriptor
-        Dim r As CompanyFieldDescriptor
         ' Rebuilds the "Table.Column" name, for example "Company.City", and looks up the company
         ' descriptor for it.
-        r = ACTAPP.ActFramework.Companies.GetCompanyFieldDescriptor(Field.TableName & "." & Field.ColumnName)
-        Return r
+        Return ACTAPP.ActFramework.Companies.GetCompanyFieldDescriptor(Field.TableName & "." & Field.ColumnName)
     End Function
 
     ''' <summary>

@@ -93,9 +93,7 @@ Public Class ContactComboBox
     Private Function Convert(ByVal Field As FieldDescriptor) As ContactFieldDescriptor
         ' The contact descriptor is looked up by "Table.Column". For example, TBL_CONTACT and
         ' COMPANYNAME become "TBL_CONTACT.COMPANYNAME".
-        Dim cFd As ContactFieldDescriptor = ACTAPP.ActFramework.Contacts.GetContactFieldDescriptor(Field.TableName & "." & Field.ColumnName)
-
-        Return cFd
+        Return ACTAPP.ActFramework.Contacts.GetContactFieldDescriptor(Field.TableName & "." & Field.ColumnName)
     End Function
 
     Public Property Value() As Object

@@ -60,7 +60,7 @@ Public Class GroupComboBox
         If Not ACTAPP.CurrentViewName = "Act.UI.IGroupDetailView" Then
             Throw New clsLayoutControlsException("Current View is incompatible.")
         End If
-        Dim astr() As String = FieldName.Split(CType(".", Char))
+        Dim astr() As String = FieldName.Split("."c)
         ' A field named "Table.Hierarchy" maps to the navigation combo box rather than a group
         ' field, so Value returns Nothing for it. A name without a dot fails here with an index
         ' error.
@@ -73,14 +73,11 @@ Public Class GroupComboBox
         End If
         _origForeColor = CType(_cbo.ForeColor, System.Drawing.Color)
         _OrigBackColor = CType(_cbo.BackColor, System.Drawing.Color)
-        _origForeColor = CType(_cbo.ForeColor, System.Drawing.Color)
-        _OrigBackColor = CType(_cbo.BackColor, System.Drawing.Color)
         _FullProtect = FullProtect
     End Sub
 
     Private Function Convert(ByVal Field As Act.Framework.Database.FieldDescriptor) As Act.Framework.Groups.GroupFieldDescriptor
-        Dim t As Act.Framework.Groups.GroupFieldDescriptor = ACTAPP.ActFramework.Groups.GetGroupFieldDescriptor(Field.TableName & "." & Field.ColumnName)
-        Return t
+        Return ACTAPP.ActFramework.Groups.GetGroupFieldDescriptor(Field.TableName & "." & Field.ColumnName)
     End Function
     ''' <summary>
     ''' Reads the value through the field descriptor for ApplicationState.CurrentGroup. The setter
@@ -285,7 +282,7 @@ Public Class GroupComboBox
                 Do
                     If TypeOf childControl Is GroupPickListControl Then
                         Dim gplControl As GroupPickListControl = CType(childControl, GroupPickListControl)
-                        Dim fd As Act.Framework.Groups.GroupFieldDescriptor = CType(gplControl.GroupFieldDescriptor, Act.Framework.Groups.GroupFieldDescriptor)
+                        Dim fd As Act.Framework.Groups.GroupFieldDescriptor = gplControl.GroupFieldDescriptor
                         If Not fd Is Nothing Then
                             If fd.Name = Field.Name Then
                                 Return gplControl
@@ -311,8 +308,7 @@ Public Class GroupComboBox
                 Do
                     ' The combo box is matched by its control name, not by a field descriptor.
                     If childControl.Name = "NavComboBox" Then
-                        Dim navcombo As Act.UI.Designer.Controls.ComboBox = CType(childControl, Act.UI.Designer.Controls.ComboBox)
-                        Return navcombo
+                        Return CType(childControl, Act.UI.Designer.Controls.ComboBox)
                     End If
                     ' Get the next Control for processing
                     childControl = cControl.GetNextControl(childControl, True)

@@ -26,7 +26,7 @@ Public Class LayoutTabPage
         ' The name must have exactly two dot-separated parts, e.g. "Contact.Notes", so tab text
         ' containing a dot is rejected. The prefix picks the view searched, while the stored type
         ' comes from rType.
-        Dim a() As String = FullName.Split(New Char() {CChar(".")})
+        Dim a() As String = FullName.Split("."c)
         If a.GetUpperBound(0) <> 1 Then Throw New clsLayoutControlsException("Invalid Tab Name.")
         If a(0) = "Contact" Then
             _Tab = CType(GetTab(a(1), RecordType.Contact), TabPage)
@@ -88,8 +88,6 @@ Public Class LayoutTabPage
     End Property
 
     Private Function GetTab(ByVal Text As String, ByVal ViewType As RecordType) As Object
-        Dim oResult As Object
-
         Select Case ViewType
             Case RecordType.Contact
                 ' The current view must already be the matching detail view.
@@ -112,8 +110,7 @@ Public Class LayoutTabPage
                     If TypeOf c Is TabPage Then
                         t = CType(c, TabPage)
                         If t.Text = Text Then
-                            oResult = t
-                            Return oResult
+                            Return t
                         End If
                     End If
                     c = cControl.GetNextControl(c, True)
@@ -122,7 +119,7 @@ Public Class LayoutTabPage
             End If
         Next
 
-        Return oResult
+        Return Nothing
     End Function
 
     Public Shared Function GetTabPages(ByVal ViewType As Act.Framework.RecordType) As ArrayList
@@ -160,7 +157,7 @@ Public Class LayoutTabPage
         Next c
         ' A view without tab pages has no tab control to read hidden names from.
         If Not tcTabLayout Is Nothing AndAlso Not tcTabLayout.Tag Is Nothing Then
-            Dim a() As String = tcTabLayout.Tag.ToString.Split(New [Char]() {CChar("|")})
+            Dim a() As String = tcTabLayout.Tag.ToString.Split("|"c)
             Dim i As Integer
             For i = 0 To a.GetUpperBound(0)
                 If a(i) <> "" Then

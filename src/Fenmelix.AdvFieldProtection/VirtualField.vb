@@ -9,7 +9,7 @@ Public Class VirtualField
     ''' </summary>
     Sub New(ByVal Name As String)
         _Name = Name
-        Dim astr() As String = _Name.Split(CType(".", Char))
+        Dim astr() As String = _Name.Split("."c)
         _TableName = astr(0)
         _ColumnName = astr(1)
     End Sub
