@@ -154,7 +154,7 @@ Module Module1
     ' Only exceptions whose text contains "Fenmelix", in any case, are shown, so host and other
     ' add-in errors are left alone.
     If InStr(ex.ToString, "Fenmelix", CompareMethod.Text) > 0 Then
-      Dim f As New FormError(cAppName, cAppVersion, "Unhandled Exception" & Chr(13) & ex.ToString)
+      Dim f As New FormError(cAppName, cAppVersion, "Unhandled Exception" & vbCr & ex.ToString)
       f.ShowDialog()
     End If
   End Sub
@@ -162,7 +162,7 @@ Module Module1
   Public Sub GlobalExceptionControl(ByVal sender As Object, ByVal t As System.Threading.ThreadExceptionEventArgs)
     Dim ex As Exception = t.Exception
     If InStr(ex.ToString, "Fenmelix", CompareMethod.Text) > 0 Then
-      Dim F As New FormError(cAppName, cAppVersion, "Global Exception" & Chr(13) & ex.ToString)
+      Dim F As New FormError(cAppName, cAppVersion, "Global Exception" & vbCr & ex.ToString)
       F.ShowDialog()
     End If
   End Sub

@@ -169,10 +169,7 @@ Module Module1
         Catch 'Tracing
         End Try
         If sPassword <> "" Then
-            ' This path and the Data.dat path below must stay equal to cUsersFile and
-            ' cSchemesFile, which are the files actually parsed.
-            Dim fileChk As System.IO.FileInfo = New System.IO.FileInfo(Application.StartupPath & _
-                                      "\Plugins\Fenmelix\Advanced Field Protection\Users.dat")
+            Dim fileChk As System.IO.FileInfo = New System.IO.FileInfo(cUsersFile)
             If Not fileChk.Exists Then
                 bLockIt = True
                 Try   'Tracing
@@ -184,8 +181,7 @@ Module Module1
                 End Try
                 Exit Function
             Else
-                fileChk = New System.IO.FileInfo(Application.StartupPath & _
-                                            "\Plugins\Fenmelix\Advanced Field Protection\Data.dat")
+                fileChk = New System.IO.FileInfo(cSchemesFile)
                 If Not fileChk.Exists Then
                     bLockIt = True
                     Try   'Tracing
